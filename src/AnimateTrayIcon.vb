@@ -94,6 +94,7 @@ Public Class AnimateTrayIcon
     <STAThread()> Public Shared Sub Main()
         Dim trayApp As New AnimateTrayIcon
         trayApp.Run()
+        trayApp.tryIcon.Dispose()
     End Sub
     Public iiconok As System.Drawing.Icon
     Dim iiconerr As System.Drawing.Icon
@@ -143,8 +144,8 @@ Public Class AnimateTrayIcon
                         IconOK()
                     End If
                 Else
-                    tryIcon.Text = "Not connected to the DTU Wireless net"
                     IconSoso()
+                    tryIcon.Text = "Not connected to the DTU Wireless net"
 
                 End If
             Catch ex As Exception
@@ -190,7 +191,7 @@ Public Class AnimateTrayIcon
         client.ReceiveTimeout = 500
         client.SendTimeout = 500
         Try
-            client.Connect(System.Net.IPAddress.Parse("66.249.93.99"), 80) ' google
+            client.Connect(System.Net.IPAddress.Parse(ConfigurationManager.AppSettings("checkConnectAddress")), 80) ' google
 
         Catch e As Exception
 
@@ -214,7 +215,7 @@ Public Class AnimateTrayIcon
 
         Try
 
-            res = web.UploadData("https://auth.wireless.dtu.dk/index.cgi", "POST", d)
+            res = web.UploadData(ConfigurationManager.AppSettings("loginUrl"), "POST", d)
 
             result = System.Text.Encoding.ASCII.GetString(res)
 
