@@ -62,7 +62,7 @@ Public Class AutoLoginTests
     <Fact>
     Public Sub OffTheNetworkSaysNotConnectedAndPostsNothing()
         SaveCredentials("s123456", "secret")
-        Using key As RegistryKey = Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Services\Tcpip\Parameters")
+        Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(WirelessNetwork.ParametersKey)
             key.SetValue("DhcpDomain", "example.org")
         End Using
         Assert.Equal("Not connected to the DTU Wireless net", RunTray(Function(tray) Not tray.tryIcon.Text.StartsWith("DTU Autologin")))

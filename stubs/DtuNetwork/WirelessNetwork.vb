@@ -5,7 +5,7 @@
 ' Usage: mono DtuNetwork.exe username password   (Enter stops it and puts the DHCP domain back)
 Public Class WirelessNetwork
     Public Const LoginPrefix As String = "http://127.0.0.1:8478/"
-    Const ParametersKey As String = "SYSTEM\CurrentControlSet\Services\Tcpip\Parameters"
+    Public Const ParametersKey As String = "SYSTEM\CurrentControlSet\Services\Tcpip\Parameters"
 
     Public ReadOnly Attempts As New List(Of String)
     Private ReadOnly username, password As String
@@ -67,10 +67,11 @@ Public Class WirelessNetwork
             internet.Start()
             internet.BeginAcceptTcpClient(AddressOf Connected, Nothing)
         End If
+        Dim attempt As String = fields("user") & If(ok, " accepted", " refused")
         SyncLock Attempts
-            Attempts.Add(fields("user") & If(ok, " accepted", " refused"))
-            Console.WriteLine("Login of " & Attempts(Attempts.Count - 1))
+            Attempts.Add(attempt)
         End SyncLock
+        Console.WriteLine("Login of " & attempt)
         login.BeginGetContext(AddressOf Answer, Nothing)
     End Sub
 
