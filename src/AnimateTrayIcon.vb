@@ -191,7 +191,7 @@ Public Class AnimateTrayIcon
         client.ReceiveTimeout = 500
         client.SendTimeout = 500
         Try
-            client.Connect(System.Net.IPAddress.Parse(ConfigurationManager.AppSettings("checkConnectAddress")), 80) ' google
+            client.Connect(System.Net.IPAddress.Parse(ConfigurationManager.AppSettings("checkConnectAddress")), 80) ' google, as shipped in App.config
 
         Catch e As Exception
 
