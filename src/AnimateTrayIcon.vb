@@ -23,9 +23,9 @@ Public Class AnimateTrayIcon
         iiconerr = Icon.FromHandle(CType(Me.imlIcons.Images(0), Bitmap).GetHicon)
         iiconsoso = Icon.FromHandle(CType(Me.imlIcons.Images(2), Bitmap).GetHicon)
         path = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\"
+        Dim filestream As Object = Nothing
         Try
             ''''''''LOAD SETTINGS''''''''
-            Dim filestream As Object
             filestream = New FileStream(path + "dtulogin.dat", FileMode.Open)
             Dim formatter As New XmlSerializer(GetType(Csettings))
             Dim readerSettings As New XmlReaderSettings
@@ -34,11 +34,12 @@ Public Class AnimateTrayIcon
             Dim settigs As New Csettings
             settigs = CType(formatter.Deserialize(XmlReader.Create(CType(filestream, Stream), readerSettings)), Csettings)
             Me.username = settigs.username
-            Me.password = settigs.password
+            Me.password = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(settigs.password), Nothing, DataProtectionScope.CurrentUser))
             filestream.Close()
             filestream.dispose()
             formatter = Nothing
         Catch ex As Exception
+            If filestream IsNot Nothing Then filestream.Close()
 
         End Try
 
@@ -234,6 +235,7 @@ Public Class AnimateTrayIcon
 
 
         Catch ex As Exception
+            IconErr()
             result = ""
             res = Nothing
             d = Nothing

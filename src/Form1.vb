@@ -31,10 +31,10 @@ Public Class Form1
     End Sub
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
+        Dim filestream As Object = Nothing
         Try
 
             ''''''''LOAD SETTINGS''''''''
-            Dim filestream As Object
             filestream = New FileStream(path + "dtulogin.dat", FileMode.Open)
             Dim formatter As New XmlSerializer(GetType(Csettings))
             Dim readerSettings As New XmlReaderSettings
@@ -43,13 +43,14 @@ Public Class Form1
             Dim settigs As New Csettings
             settigs = CType(formatter.Deserialize(XmlReader.Create(CType(filestream, Stream), readerSettings)), Csettings)
             Me.username = settigs.username
-            Me.password = settigs.password
+            Me.password = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(settigs.password), Nothing, DataProtectionScope.CurrentUser))
             Me.Uname.Text = Me.username
             Me.pwd.Text = Me.password
             filestream.close()
             Debug.WriteLine(Me.username)
         Catch ex As Exception
             Debug.WriteLine(ex.Message)
+            If filestream IsNot Nothing Then filestream.close()
         End Try
     End Sub
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
@@ -59,7 +60,7 @@ Public Class Form1
             Dim formatter As New XmlSerializer(GetType(Csettings))
             Dim settings As New Csettings
 
-            settings.password = Me.pwd.Text
+            settings.password = Convert.ToBase64String(ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(Me.pwd.Text), Nothing, DataProtectionScope.CurrentUser))
             settings.username = Me.Uname.Text
 
             formatter.Serialize(CType(filestream, Stream), settings)

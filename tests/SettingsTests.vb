@@ -12,7 +12,8 @@ Public MustInherit Class ConfigFolderTest
     End Sub
 
     Protected Sub SaveCredentials(ByVal username As String, ByVal password As String)
-        File.WriteAllText(datFile, "<Csettings><username>" & username & "</username><password>" & password & "</password></Csettings>")
+        File.WriteAllText(datFile, "<Csettings><username>" & username & "</username><password>" &
+                          Convert.ToBase64String(ProtectedData.Protect(Text.Encoding.UTF8.GetBytes(password), Nothing, DataProtectionScope.CurrentUser)) & "</password></Csettings>")
     End Sub
 
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
@@ -52,6 +53,7 @@ Public Class SettingsTests
             dialog.Button1.PerformClick()
             Assert.Equal("s123456", tray.username)
             Assert.Equal("secret", tray.password)
+            If saveTicked Then Assert.DoesNotContain("secret", File.ReadAllText(datFile))
         End Using
         Using restarted As New AnimateTrayIcon
             Assert.Equal(If(saveTicked, "secret", Nothing), restarted.password)
