@@ -23,7 +23,7 @@ Public Class AnimateTrayIcon
         iiconerr = Icon.FromHandle(CType(Me.imlIcons.Images(0), Bitmap).GetHicon)
         iiconsoso = Icon.FromHandle(CType(Me.imlIcons.Images(2), Bitmap).GetHicon)
         path = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\"
-        Dim filestream As Object = Nothing
+        Dim filestream As FileStream = Nothing
         Try
             ''''''''LOAD SETTINGS''''''''
             filestream = New FileStream(path + "dtulogin.dat", FileMode.Open)
@@ -31,10 +31,9 @@ Public Class AnimateTrayIcon
             Dim readerSettings As New XmlReaderSettings
             readerSettings.DtdProcessing = DtdProcessing.Prohibit
             readerSettings.XmlResolver = Nothing
-            Dim settigs As New Csettings
-            settigs = CType(formatter.Deserialize(XmlReader.Create(CType(filestream, Stream), readerSettings)), Csettings)
-            Me.username = settigs.username
-            Me.password = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(settigs.password), Nothing, DataProtectionScope.CurrentUser))
+            Dim settings As Csettings = CType(formatter.Deserialize(XmlReader.Create(filestream, readerSettings)), Csettings)
+            Me.username = settings.username
+            Me.password = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(settings.password), Nothing, DataProtectionScope.CurrentUser))
             filestream.Close()
             filestream.dispose()
             formatter = Nothing

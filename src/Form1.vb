@@ -31,7 +31,7 @@ Public Class Form1
     End Sub
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim filestream As Object = Nothing
+        Dim filestream As FileStream = Nothing
         Try
 
             ''''''''LOAD SETTINGS''''''''
@@ -40,10 +40,9 @@ Public Class Form1
             Dim readerSettings As New XmlReaderSettings
             readerSettings.DtdProcessing = DtdProcessing.Prohibit
             readerSettings.XmlResolver = Nothing
-            Dim settigs As New Csettings
-            settigs = CType(formatter.Deserialize(XmlReader.Create(CType(filestream, Stream), readerSettings)), Csettings)
-            Me.username = settigs.username
-            Me.password = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(settigs.password), Nothing, DataProtectionScope.CurrentUser))
+            Dim settings As Csettings = CType(formatter.Deserialize(XmlReader.Create(filestream, readerSettings)), Csettings)
+            Me.username = settings.username
+            Me.password = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(settings.password), Nothing, DataProtectionScope.CurrentUser))
             Me.Uname.Text = Me.username
             Me.pwd.Text = Me.password
             filestream.close()
@@ -55,7 +54,7 @@ Public Class Form1
     End Sub
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         If Me.CheckBox1.Checked Then
-            Dim filestream As Object
+            Dim filestream As FileStream
             filestream = New FileStream(path + "dtulogin.dat", FileMode.Create)
             Dim formatter As New XmlSerializer(GetType(Csettings))
             Dim settings As New Csettings
@@ -63,7 +62,7 @@ Public Class Form1
             settings.password = Convert.ToBase64String(ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(Me.pwd.Text), Nothing, DataProtectionScope.CurrentUser))
             settings.username = Me.Uname.Text
 
-            formatter.Serialize(CType(filestream, Stream), settings)
+            formatter.Serialize(filestream, settings)
             filestream.Close()
         End If
         Me.trayicon.username = Me.Uname.Text
