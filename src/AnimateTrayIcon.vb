@@ -101,8 +101,8 @@ Public Class AnimateTrayIcon
     Public iiconsoso As System.Drawing.Icon
     Public web As New System.Net.WebClient
     ''''''''''''
-    Public d() As Byte
-    Public res() As Byte
+    Public postData() As Byte
+    Public response() As Byte
     Public result As String
     Public path As String
 
@@ -117,17 +117,17 @@ Public Class AnimateTrayIcon
 
         ''''''''''
         Dim wshshell As Object
-        Dim res As String
-        Dim value As Integer
+        Dim dhcpDomain As String
+        Dim interval As Integer
         Dim visible As Boolean
 
         wshshell = CreateObject("WScript.Shell")
 
-        value = 1000 'Initial value of internal variable
+        interval = 1000
 
         While (MyClass.mbRunning)
             'Program runs here
-            System.Threading.Thread.Sleep(value)
+            System.Threading.Thread.Sleep(interval)
             Application.DoEvents()
             Try
                 Try
@@ -135,8 +135,8 @@ Public Class AnimateTrayIcon
                 Catch
                     visible = False
                 End Try
-                res = wshshell.RegRead("HKLM\SYSTEM\CurrentControlSet\Services\Tcpip\Parameters\DhcpDomain") 'dhcp check
-                If visible = False And LCase(res) = "wireless.dtu.dk" Then
+                dhcpDomain = wshshell.RegRead("HKLM\SYSTEM\CurrentControlSet\Services\Tcpip\Parameters\DhcpDomain") 'dhcp check
+                If visible = False And LCase(dhcpDomain) = "wireless.dtu.dk" Then
                     Debug.WriteLine("alive...")
                     If Not checkConnect() Then
                         doConnect()
@@ -211,18 +211,18 @@ Public Class AnimateTrayIcon
 
         web.Headers.Add("Content-Type", "application/x-www-form-urlencoded")
 
-        d = System.Text.Encoding.ASCII.GetBytes("user=" & Uri.EscapeDataString("" & username) & "&passwd=" & Uri.EscapeDataString("" & password) & "&.submit=Validate")
+        postData = System.Text.Encoding.ASCII.GetBytes("user=" & Uri.EscapeDataString("" & username) & "&passwd=" & Uri.EscapeDataString("" & password) & "&.submit=Validate")
 
         Try
 
-            res = web.UploadData(ConfigurationManager.AppSettings("loginUrl"), "POST", d)
+            response = web.UploadData(ConfigurationManager.AppSettings("loginUrl"), "POST", postData)
 
-            result = System.Text.Encoding.ASCII.GetString(res)
+            result = System.Text.Encoding.ASCII.GetString(response)
 
             If InStr(result, "accepted") Then
                 result = ""
-                res = Nothing
-                d = Nothing
+                response = Nothing
+                postData = Nothing
                 Return True
             Else
                 settingsform = New Form1(Me)
@@ -236,8 +236,8 @@ Public Class AnimateTrayIcon
         Catch ex As Exception
             IconErr()
             result = ""
-            res = Nothing
-            d = Nothing
+            response = Nothing
+            postData = Nothing
 
             Return False
 
